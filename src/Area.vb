@@ -401,7 +401,8 @@ Public Class Area
             Active = nz(DataRow.Item("Active"), False)
             DataSourceId = nz(DataRow.Item("DataSourceId"), Guid.Empty)
 
-            ' Child vertex rows are appended to AreaVertices; the list is not cleared first.
+            ' The list is cleared first, so loading again (as Copy does) does not double the vertices.
+            AreaVertices.Clear()
             For Each ChildRow In DataRow.GetChildRows("AreaVertices")
                 AreaVertices.Add(New AreaVertex(Me, ChildRow))
             Next
@@ -523,7 +524,7 @@ Public Class Area
                 Dim InnerIndex(50) As Integer
                 Dim CoordIndex As Integer
 
-                WKT.WKTParse(Wkt, Coord, InnerIndex, CoordIndex, XMin, YMin, XMax, YMax)
+                ProjectionUtilities.Convert.WKT.WKTParse(Wkt, Coord, InnerIndex, CoordIndex, XMin, YMin, XMax, YMax)
 
                 ' Stores the parsed bounds in the row before the vertices are added.
                 UpdateRow()

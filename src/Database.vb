@@ -192,6 +192,7 @@ Public Class Database
             If DTable.RowCount = 0 Then
                 DataRow = DTab.NewRow
                 DataRow("DatabaseId") = Guid.NewGuid()
+                DTab.Rows.Add(DataRow)
                 DTable.Save(ErrMsg)
                 If ErrMsg <> "" Then
                     MsgBox(ErrMsg)
@@ -274,7 +275,7 @@ Public Class Database
     ''' </summary>
     Public Sub UpdateProject()
 
-        Dim PointList As New Project 'Get full point list
+        Dim PointList As New Project(ConnectData) 'Get full point list
         Dim SPt As New Point
         Dim ToProj As Integer
         Dim ToX As Double
@@ -346,7 +347,7 @@ Public Class Database
                         SPt.Y1 = Y
                         Changed = True
                     End If
-                ElseIf SPt.Projection2 <> -999 AndAlso SPt.X2 <> -999 AndAlso SPt.Y2 <> -999 Then
+                ElseIf Not (SPt.Projection1 = Projection AndAlso SPt.X1 <> -999 AndAlso SPt.Y1 <> -999) AndAlso SPt.Projection2 <> -999 AndAlso SPt.X2 <> -999 AndAlso SPt.Y2 <> -999 Then
                     If TR.Transform(SPt.Projection2, SPt.X2, SPt.Y2, SPt.Z2, X, Y, Z, ErrMsg) Then
                         SPt.Projection1 = CInt(Projection)
                         SPt.X1 = X
@@ -379,6 +380,7 @@ Public Class Database
                 ' causes no row updates.
                 If Changed Then SPt.UpdateRow()
             Next
+            PointList.PointDataSet.Save(Nothing, Nothing)
 
         Catch ex As Exception
             MsgBox(ex.ToString)
