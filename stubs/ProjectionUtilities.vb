@@ -46,10 +46,11 @@ Namespace ProjectionUtilities
             Try
                 Dim Factory As New CoordinateSystemFactory
                 Dim Conversion = New CoordinateTransformationFactory().CreateFromCoordinateSystems(Factory.CreateFromWkt(List(FromProjection)), Factory.CreateFromWkt(List(ToProjection)))
-                Dim Result() As Double = Conversion.MathTransform.Transform(New Double() {X, Y, Z})
+                ' Both systems are two-dimensional: Z is passed through.
+                Dim Result() As Double = Conversion.MathTransform.Transform(New Double() {X, Y})
                 X2 = Result(0)
                 Y2 = Result(1)
-                Z2 = Result(2)
+                Z2 = Z
                 Return True
             Catch ex As Exception
                 ErrMsg = ex.Message
