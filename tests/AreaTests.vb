@@ -45,6 +45,10 @@ Public Class AreaTests
         Assert.Equal({0.0, 0.0, 1000.0, 500.0}, {Loaded.XMin, Loaded.YMin, Loaded.XMax, Loaded.YMax})
         Assert.Equal({0.0, 0.0, 1000.0, 0.0}, Loaded.AreaVertices.OrderBy(Function(V) V.Sequence).Select(Function(V) V.X))
 
+        Loaded.ProjectId = Guid.Empty
+        Loaded.UpdateRowKeys()
+        Assert.True(IsDBNull(Loaded.DataRow("ProjectId")))
+
         Loaded.Delete()
         Loaded.Project.PointDataSet.Save(Nothing, Nothing)
         Assert.Equal(0, Query(ConnectData, "SELECT * FROM Areas").Rows.Count)
