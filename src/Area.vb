@@ -726,9 +726,8 @@ Public Class Area
 
                         If IsNothing(SelectionId) Then
                             SelectionId = New SelectionId(Me.Selection, DR("PointId"))
+                            Me.Selection.SelectionIds.Add(SelectionId)
                         End If
-
-                        Me.Selection.SelectionIds.Add(SelectionId)
                     End If
                 Next
             Next

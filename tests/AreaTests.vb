@@ -174,13 +174,15 @@ Public Class AreaTests
         Dim First = AddPoint(ProjectId, 10, 10)
         Dim Area As New Area(New Project(ConnectData, ProjectId), "Box", 0, 0, 50, 50)
         Area.Search()
-        Execute(ConnectData, "DELETE FROM Points")
         Dim Second = AddPoint(ProjectId, 20, 20)
 
+        ' The point found again is not listed a second time.
         Area.Overwrite = False
         Area.Search()
         Assert.Equal({First, Second}.OrderBy(Function(Id) Id), Selected(Area).OrderBy(Function(Id) Id))
+        Assert.Equal(2, Area.Selection.SelectionIds.Count)
 
+        Execute(ConnectData, "DELETE FROM Points WHERE PointId = @P0", First)
         Area.Overwrite = True
         Area.Search()
         Assert.Equal({Second}, Selected(Area))
