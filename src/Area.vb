@@ -34,9 +34,9 @@ Public Class Area
     ''' <summary>
     ''' Holds the "Area" column, the area's name.
     ''' </summary>
-    Public Property awx As String
+    Public Property AreaName As String
         Get
-            awx = _Area
+            AreaName = _Area
         End Get
         Set
             _Area = Value
@@ -260,8 +260,8 @@ Public Class Area
 
             Do
                 I += 1
-                awx = "Area" & Format(I, "00")
-            Loop While Not IsNothing(Me.Project.Areas.Find(FindByArea(awx)))
+                AreaName = "Area" & Format(I, "00")
+            Loop While Not IsNothing(Me.Project.Areas.Find(FindByArea(AreaName)))
 
             ProjectPointsOnly = False
             Primary = True
@@ -287,7 +287,7 @@ Public Class Area
 
             ProjectId = Project.ProjectId
             AreaId = Guid.NewGuid
-            awx = AreaName
+            Me.AreaName = AreaName
             ProjectPointsOnly = False
             Primary = True
             Overwrite = True
@@ -310,7 +310,7 @@ Public Class Area
 
             ProjectId = Project.ProjectId
             AreaId = Guid.NewGuid
-            awx = AreaName
+            Me.AreaName = AreaName
             Me.XMin = XMin
             Me.YMin = YMin
             Me.XMax = XMax
@@ -376,11 +376,11 @@ Public Class Area
         Try
             ProjectId = nz(DataRow.Item("ProjectId"), Guid.Empty)
             AreaId = nz(DataRow.Item("AreaId"), Guid.Empty)
-            awx = nz(DataRow.Item("Area"), "")
-            change(awx, vbNewLine, "")
-            change(awx, vbCr, "")
-            change(awx, vbLf, "")
-            change(awx, vbTab, "")
+            AreaName = nz(DataRow.Item("Area"), "")
+            change(AreaName, vbNewLine, "")
+            change(AreaName, vbCr, "")
+            change(AreaName, vbLf, "")
+            change(AreaName, vbTab, "")
             Description = nz(DataRow.Item("Description"), "")
             Projection = nz(DataRow.Item("Projection"), -999)
             XMin = nz(DataRow.Item("XMin"), -999)
@@ -426,7 +426,7 @@ Public Class Area
         Try
             DataRow("ProjectId") = nulv(ProjectId, Guid.Empty)
             DataRow("AreaId") = nulv(AreaId, Guid.Empty)
-            DataRow("Area") = nulv(awx, "")
+            DataRow("Area") = nulv(AreaName, "")
             DataRow("Description") = nulv(Description, "")
             DataRow("Projection") = nulv(Projection, -999)
             DataRow("XMin") = nulv(XMin, -999)
@@ -633,7 +633,7 @@ Public Class Area
             ' The selection is created on first search, named after the area. Its id is written
             ' back to this area's row.
             If IsNothing(Me.Selection) Then
-                Me.Selection = New Selection(Me.Project, awx)
+                Me.Selection = New Selection(Me.Project, AreaName)
                 Me.SelectionId = Me.Selection.SelectionId
                 UpdateRow()
             End If
@@ -748,6 +748,6 @@ Public Class Area
     Public Shared Function FindByArea(ByVal Area As String) As Predicate(Of Area)
         ' Both names are trimmed. Option Compare Text makes the match ignore case, so "area01"
         ' finds "Area01".
-        FindByArea = Function(Area2) Trim(Area) = Trim(Area2.awx)
+        FindByArea = Function(Area2) Trim(Area) = Trim(Area2.AreaName)
     End Function
 End Class

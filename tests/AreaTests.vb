@@ -27,7 +27,7 @@ Public Class AreaTests
         Dim Area As New Area(Project)
         Dim Bounded As New Area(Project, "Bounded", 1, 2, 3, 4)
 
-        Assert.Equal("Area02", Area.awx)
+        Assert.Equal("Area02", Area.AreaName)
         Assert.Equal(ProjectId, Bounded.DataRow("ProjectId"))
         Assert.Equal({1.0, 2.0, 3.0, 4.0}, {Bounded.DataRow("XMin"), Bounded.DataRow("YMin"), Bounded.DataRow("XMax"), Bounded.DataRow("YMax")})
         Assert.True(Bounded.DataRow("Primary") And Bounded.DataRow("Overwrite") And Bounded.DataRow("Active"))
@@ -41,7 +41,7 @@ Public Class AreaTests
         Area.Save()
 
         Dim Loaded As New Area(New Project(ConnectData, ProjectId), Area.AreaId)
-        Assert.Equal({"Search", "Trench"}, {Loaded.awx, Loaded.Description})
+        Assert.Equal({"Search", "Trench"}, {Loaded.AreaName, Loaded.Description})
         Assert.Equal({0.0, 0.0, 1000.0, 500.0}, {Loaded.XMin, Loaded.YMin, Loaded.XMax, Loaded.YMax})
         Assert.Equal({0.0, 0.0, 1000.0, 0.0}, Loaded.AreaVertices.OrderBy(Function(V) V.Sequence).Select(Function(V) V.X))
 
@@ -64,7 +64,7 @@ Public Class AreaTests
         Other.UpdateRow()
 
         Area.Copy(Other)
-        Assert.Equal({"Other", "From other"}, {Area.awx, Area.Description})
+        Assert.Equal({"Other", "From other"}, {Area.AreaName, Area.Description})
         Assert.Equal(0.0, Area.XMin)
         Assert.NotEqual(Other.AreaId, Area.AreaId)
         Assert.Equal(5, Area.AreaVertices.Count)
