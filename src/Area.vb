@@ -548,8 +548,6 @@ Public Class Area
     ''' updated here.
     ''' </summary>
     Public Sub UpdateMinMax()
-        Dim I As Integer = 0
-
         Try
             XMin = 9000000000
             YMin = 9000000000
@@ -623,7 +621,7 @@ Public Class Area
     Public Sub Search(Optional ByVal ParentForm As Object = Nothing)
         Dim DT As System.Data.DataTable
         Dim DR As DataRow
-        Dim I, J, K As Integer
+        Dim J, K As Integer
         Dim X, Y As Double
         Dim X2(1000), Y2(1000) As Double
         Dim Condition As String = ""
@@ -720,9 +718,7 @@ Public Class Area
                     End If
 
                     If (J = 0 OrElse ChPolygon(X2, Y2, J, X, Y, 0)) Then
-                        I += 1
-                        Dim SelectionId As New SelectionId(Me.Selection)
-                        SelectionId = Me.Selection.SelectionIds.Find(PointUtilities.SelectionId.FindById(DR("PointId")))
+                        Dim SelectionId As SelectionId = Me.Selection.SelectionIds.Find(PointUtilities.SelectionId.FindById(DR("PointId")))
 
                         If IsNothing(SelectionId) Then
                             SelectionId = New SelectionId(Me.Selection, DR("PointId"))

@@ -217,7 +217,6 @@ Public Class Database
     ''' </summary>
     Private Sub Load()
 
-        Dim ErrMsg As String = ""
         Try
             If DTab.Columns.Contains("DatabaseId") Then DatabaseId = nz(DataRow("DatabaseId"), Guid.Empty)
             If DTab.Columns.Contains("Description") Then Description = nz(DataRow("Description"), "")
@@ -246,7 +245,6 @@ Public Class Database
     ''' </summary>
     Public Sub UpdateRow()
 
-        Dim ErrMsg As String = ""
         Try
             If DTab.Columns.Contains("DatabaseId") Then DataRow("DatabaseId") = nulv(DatabaseId, Guid.Empty)
             If DTab.Columns.Contains("Description") Then DataRow("Description") = nulv(Description, "")
@@ -276,7 +274,7 @@ Public Class Database
     Public Sub UpdateProject()
 
         Dim PointList As New Project(ConnectData) 'Get full point list
-        Dim SPt As New Point
+        Dim SPt As Point
         Dim ToProj As Integer
         Dim ToX As Double
         Dim ToY As Double

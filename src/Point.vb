@@ -152,8 +152,6 @@ Public Class Point
         End Set
     End Property
 
-    Public Sub New()
-    End Sub
     Public Sub New(ByVal DataRow As DataRow)
         Try
             Me.DataRow = DataRow

@@ -16,24 +16,14 @@ Public Class SelectionId
     End Property
 
     ''' <summary>
-    ''' Its row joins no table, so one that is dropped leaves nothing behind.
-    ''' </summary>
-    Public Sub New(ByVal Selection As Selection)
-        Try
-            Me.Selection = Selection
-            DataRow = Selection.SelectionIdsDataTab.NewRow
-            DataRow("SelectionId") = Selection.SelectionId
-        Catch ex As Exception
-            MsgBox(ex.ToString)
-        End Try
-    End Sub
-    ''' <summary>
     ''' Adds a row for the point to the selection's SelectionIds table.
     ''' </summary>
     Public Sub New(ByVal Selection As Selection, ByVal PointId As Guid)
-        Me.New(Selection)
         Try
+            Me.Selection = Selection
             Me.PointId = PointId
+            DataRow = Selection.SelectionIdsDataTab.NewRow
+            DataRow("SelectionId") = Selection.SelectionId
             DataRow("PointId") = PointId
             Selection.SelectionIdsDataTab.Rows.Add(DataRow)
         Catch ex As Exception
