@@ -295,7 +295,7 @@ Public Class Database
             PL = New ProjectionUtilities.ProjectionList(ConnectData)
             ' Projection is a Long but is narrowed to Integer here, so a value outside the Integer
             ' range throws and the whole update stops before any point is touched.
-            TR = New ProjectionUtilities.Transformation(PL, CInt(Projection), Path)
+            TR = New ProjectionUtilities.Transformation(PL, Projection, Path)
             TR_LL = New ProjectionUtilities.Transformation(PL, 4326, Path)
             For Each SPt In PointList.Points
                 Changed = False
@@ -340,14 +340,14 @@ Public Class Database
                         SPt.CoordinateMethod2 = SPt.CoordinateMethod1
                         SPt.CoordinateSource2 = SPt.CoordinateSource1
                         SPt.CoordinateQuality2 = SPt.CoordinateQuality1
-                        SPt.Projection1 = CInt(Projection)
+                        SPt.Projection1 = Projection
                         SPt.X1 = X
                         SPt.Y1 = Y
                         Changed = True
                     End If
                 ElseIf Not (SPt.Projection1 = Projection AndAlso SPt.X1 <> -999 AndAlso SPt.Y1 <> -999) AndAlso SPt.Projection2 <> -999 AndAlso SPt.X2 <> -999 AndAlso SPt.Y2 <> -999 Then
                     If TR.Transform(SPt.Projection2, SPt.X2, SPt.Y2, SPt.Z2, X, Y, Z, ErrMsg) Then
-                        SPt.Projection1 = CInt(Projection)
+                        SPt.Projection1 = Projection
                         SPt.X1 = X
                         SPt.Y1 = Y
                         SPt.CoordinateMethod1 = SPt.CoordinateMethod2
